@@ -31,6 +31,10 @@ Public Class PatcherTests
         Me.display = display
         Dim info As New ProcessStartInfo("mono", Path.Combine(Root, "src", "bin", "Debug", "net48", "MakaiSenkiDisgaeaTTHCNPatch.exe")) With {.WorkingDirectory = work}
         info.Environment("DISPLAY") = display.Name
+        ' Mono's open-file dialog starts in the desktop folder and refuses every name when that
+        ' folder is missing; its settings go under HOME.
+        info.Environment("HOME") = work
+        info.Environment("XDG_DESKTOP_DIR") = work
         program = Process.Start(info)
         WaitFor(Function() FindWindow("退出程序") <> "", 60)
     End Sub
@@ -114,6 +118,7 @@ Public Class PatcherTests
         WaitFor(Function() FindWindow("File name:") <> "", 30)
         Xdotool("type --delay 15 " & image)
         Xdotool("key Return")
+        WaitFor(Function() FindWindow("File name:") = "", 30)
         WaitFor(Function() FindWindow("OK") <> "", 600)
         Xdotool("key Return")
         WaitFor(Function() FindWindow("OK") = "", 30)
