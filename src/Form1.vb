@@ -2,7 +2,7 @@ Imports System.IO
 
 Public Class Form1
 
-    Dim isosize As Integer 
+    Dim isosize As Long
     Dim temp() As Byte
     Dim temp1() As Byte
     Dim sline As String
@@ -58,11 +58,14 @@ Public Class Form1
                 SpiltStr = "."
                 For i As Integer = 1 To Len(dopen.FileName)
                     ' m ends as the position of the last "."; the output name keeps everything
-                    ' before it and adds the suffix.
+                    ' before it and adds the suffix. A file name with no "." of its own is
+                    ' kept whole.
                     m = InStrRev(dopen.FileName, SpiltStr, , CompareMethod.Binary)
                 Next
+                If m <= Len(Path.GetDirectoryName(dopen.FileName)) Then m = Len(dopen.FileName) + 1
                 sFilename = Mid(dopen.FileName, 1, m - 1) & "_CN_TorroDex.ISO"
                 ProgressBar1.Visible = True
+                Button1.Enabled = False
                 oldo = 0
                 newo = 0
  
@@ -96,9 +99,8 @@ Public Class Form1
                                 bl1 = Val(newisooffset2) * 2048 - Val(newisooffset) * 2048
                                 bl2 = 10000000
                                 ' Larger ranges are copied in 85 blocks of 10,000,000 bytes plus a
-                                ' remainder, which needs the range to be at least 850,000,000
-                                ' bytes.
-                                If bl1 <= 700000000 Then
+                                ' remainder.
+                                If bl1 <= 850000000 Then
                                     Dim contents(bl1 - 1) As Byte
                                     infile.Seek(Val(oldisooffset) * 2048, System.IO.SeekOrigin.Begin)
                                     infile.Read(contents, 0, contents.Length)
@@ -169,6 +171,7 @@ Public Class Form1
                 End Using
                 Kill("c:\TmpBK\msdres.bin")
                 Label1.Text = ""
+                Button1.Enabled = True
                 MsgBox("补丁完成！")
             Else
                 MsgBox("原版魔界战记通讯对战版ISO的容量是 901,513,216 字节，目标ISO容量" & isosize & "字节，不符！")
